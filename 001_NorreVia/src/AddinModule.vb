@@ -50,8 +50,6 @@ Public Class AddinModule
         Dim strCreationTime As DateTime = New DateTime()
         Dim strLastMainTime As DateTime = New DateTime()
 
-        Thread.CurrentThread.SetApartmentState(ApartmentState.Unknown)
-
         InitLICChecker()
 
         If Not String.IsNullOrEmpty(LICInfos.strCreationTime) Then
@@ -85,6 +83,18 @@ Public Class AddinModule
             End If
         End If
 
+        e.Result = strLastMainTime
+    End Sub
+    Private Sub bgwInitLICChecker_RunWorkerCompleted(ByVal sender As Object, ByVal e As System.ComponentModel.RunWorkerCompletedEventArgs) Handles bgwInitLICChecker.RunWorkerCompleted
+        ' The update client is made on the add-in's own thread, where its timer ticks and its
+        ' windows can be shown; a client that fails to load is only logged.
+        Try
+            StartAutoUpdate(e.Result)
+        Catch ex As Exception
+            WriteLOG("! bgwInitLICChecker_RunWorkerCompleted: " & ex.Message, False, 0)
+        End Try
+    End Sub
+    Private Sub StartAutoUpdate(ByVal strLastMainTime As DateTime)
         gobjAutoUpdate = New DranoNia.AutoUpdate.Controller.ServerClient(
          DranoNia.AutoUpdate.Controller.ServerClient.OfficeApplicationNames.Outlook, "DranoNia Anhang-Scanner",
          Reflection.Assembly.GetExecutingAssembly.Location, "ol-attscanner",
