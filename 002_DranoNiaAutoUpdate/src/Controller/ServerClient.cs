@@ -8,7 +8,7 @@ using System.Reflection;
 using System.Text;
 using System.Windows.Threading;
 using Microsoft.Win32;
-using DranoNia.AutoUpdate.Model.ServerResponse;
+using static DranoNia.AutoUpdate.Model.ServerResponse;
 using DranoNia.AutoUpdate.Resources;
 using DranoNia.AutoUpdate.View;
 using DranoNia.Logging;
