@@ -245,7 +245,7 @@ Public Class frmMain
     Private Sub ucCommOptions_ucCO_LanguageChanged(ByVal strLang As String) Handles ucCommOptions.ucCO_LanguageChanged
         On Error Resume Next
 
-        Dim objResources As ComponentModel.ComponentResourceManager
+        Dim objResources As System.ComponentModel.ComponentResourceManager
         Dim objNewCulture As CultureInfo
 
         'complete form
@@ -253,7 +253,7 @@ Public Class frmMain
         ' The resource manager picks strings for the current UI culture, so the culture must be
         ' set before ApplyResources. The setting stays in effect on this thread afterwards.
         Thread.CurrentThread.CurrentUICulture = objNewCulture
-        objResources = New ComponentModel.ComponentResourceManager(Me.GetType())
+        objResources = New System.ComponentModel.ComponentResourceManager(Me.GetType())
         objResources.ApplyResources(Me, "$this")
         SwitchControlsLanguage(Me, objResources, Me.ttForm)
 
