@@ -61,7 +61,14 @@ Namespace OutlookHost
             Explorer.Selection = If(noSelection, New Outlook.Selection(), New Outlook.Selection(Mail))
             ShowAttachments()
 
-            ' Outlook makes the add-in's class by its ProgId.
+            ' Outlook makes the add-in's class by its ProgId; what the add-in references is found
+            ' beside it.
+            Dim strAddinDir As String = IO.Path.GetDirectoryName(IO.Path.GetFullPath(addinPath))
+            AddHandler AppDomain.CurrentDomain.AssemblyResolve,
+                Function(sender, args)
+                    Dim strPath As String = IO.Path.Combine(strAddinDir, New Reflection.AssemblyName(args.Name).Name & ".dll")
+                    Return If(IO.File.Exists(strPath), Reflection.Assembly.LoadFrom(strPath), Nothing)
+                End Function
             Dim addinType As Type = Reflection.Assembly.LoadFrom(addinPath).GetTypes().First(
                 Function(t) GetType(ADXAddinModule).IsAssignableFrom(t) AndAlso
                             Attribute.IsDefined(t, GetType(Runtime.InteropServices.ProgIdAttribute)))
