@@ -79,6 +79,7 @@ Public Module modMsgBoxExInpBoxEx
             frm.Controls.Add(lbl)
 
             pnl.AutoSize = True
+            pnl.AutoSizeMode = AutoSizeMode.GrowAndShrink
             pnl.Location = New Point(12, Math.Max(lbl.Bottom, pic.Bottom) + 16)
             For i As Integer = 0 To Buttons.Length - 1
                 Dim btn As New Button
