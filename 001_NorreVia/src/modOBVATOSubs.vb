@@ -97,6 +97,9 @@ Public Module modOBVATOSubs
     Public Sub runURL(strURL As String, WindowStyle As ProcessWindowStyle, WaitForExit As Boolean)
         Try
             Dim objInfo As New ProcessStartInfo(strURL)
+            ' Mono hands a URL or document to no handler itself: on Linux the desktop's opener
+            ' is started with it.
+            If Environment.OSVersion.Platform = PlatformID.Unix Then objInfo = New ProcessStartInfo("xdg-open", """" & strURL & """")
             objInfo.UseShellExecute = True
             objInfo.WindowStyle = WindowStyle
             Dim objProc As Process = Process.Start(objInfo)
