@@ -122,11 +122,15 @@ Namespace OutlookHost
                 AddHandler CType(btn.Tag, ADXRibbonComponent).Invalidated, Sub() InvalidateRibbon()
                 If el.Ancestors(ns + "contextMenu").Any() Then m_contextMenu.Controls.Add(btn) Else m_ribbon.Controls.Add(btn)
             Next
-            InvalidateRibbon()
+            ReadCaptions()
         End Sub
 
-        ''' <summary>Reads the captions again, as Office does when the add-in invalidates its ribbon.</summary>
+        ''' <summary>Like Office, reads the captions again once the add-in's code has returned.</summary>
         Public Sub InvalidateRibbon() Implements IRibbonUI.Invalidate
+            If IsHandleCreated Then BeginInvoke(New MethodInvoker(AddressOf ReadCaptions)) Else ReadCaptions()
+        End Sub
+
+        Private Sub ReadCaptions()
             For Each btn As Button In m_ribbon.Controls.Cast(Of Control).Concat(m_contextMenu.Controls.Cast(Of Control))
                 btn.Text = CType(btn.Tag, ADXRibbonComponent).Caption
             Next
