@@ -1,7 +1,5 @@
 Public Class DialogTests
 
-    Private Const Missing As String = "(missing)"
-
     <Fact>
     Public Sub InitDialogFillsOneRowPerFile()
         Dim strDir As String = Path.Combine(Path.GetTempPath(), "NorreVia.Tests.Files")
@@ -50,14 +48,6 @@ Public Class DialogTests
             CurrLang = intCurrLang
             LangCode = strLangCode
         End Try
-    End Sub
-
-    Private Sub RestoreSetting(strKey As String, strValue As String)
-        If strValue = Missing Then
-            DeleteSetting("DranoNia", "OlAttachmScanner", strKey)
-        Else
-            SaveSetting("DranoNia", "OlAttachmScanner", strKey, strValue)
-        End If
     End Sub
 
 End Class
