@@ -532,7 +532,10 @@ Public Class frmMain
             End With
 
             ' A limit hit by the last row's upload leaves no look-up to start the wait: it starts here.
-            If btnAbort.Visible And Not tmrWait.Enabled Then tmrWait.Interval = Math.Max(60 - CInt((Now - ScanStartTime).TotalSeconds), 1) * 1000 : tmrWait.Enabled = True
+            If btnAbort.Visible And Not tmrWait.Enabled Then
+                tmrWait.Interval = Math.Max(60 - CInt((Now - ScanStartTime).TotalSeconds), 1) * 1000
+                tmrWait.Enabled = True
+            End If
 
             ' A run stopped by the rate limit keeps the busy hint. The summary appears only after
             ' a run gets through the last row.

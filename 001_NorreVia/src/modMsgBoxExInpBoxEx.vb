@@ -37,7 +37,10 @@ Public Module modMsgBoxExInpBoxEx
         Dim pnl As New FlowLayoutPanel
 
         Try
-            If Title = "" Then GetTitleText() : Title = txtTitel
+            If Title = "" Then
+                GetTitleText()
+                Title = txtTitel
+            End If
             If Heading <> "" Then Prompt = Heading & vbCrLf & vbCrLf & Prompt
             If Footer <> "" Then Prompt = Prompt & vbCrLf & vbCrLf & Footer
 
@@ -62,19 +65,24 @@ Public Module modMsgBoxExInpBoxEx
             End With
 
             Select Case IconType
-                Case eIcons.vbCritical : pic.Image = SystemIcons.Hand.ToBitmap()
-                Case eIcons.vbQuestion : pic.Image = SystemIcons.Question.ToBitmap()
-                Case eIcons.vbExclamation : pic.Image = SystemIcons.Exclamation.ToBitmap()
-                Case eIcons.vbInformation : pic.Image = SystemIcons.Information.ToBitmap()
+                Case eIcons.vbCritical
+                    pic.Image = SystemIcons.Hand.ToBitmap()
+                Case eIcons.vbQuestion
+                    pic.Image = SystemIcons.Question.ToBitmap()
+                Case eIcons.vbExclamation
+                    pic.Image = SystemIcons.Exclamation.ToBitmap()
+                Case eIcons.vbInformation
+                    pic.Image = SystemIcons.Information.ToBitmap()
             End Select
             pic.SetBounds(12, 12, 32, 32)
             pic.SizeMode = PictureBoxSizeMode.StretchImage
             pic.Visible = Not (pic.Image Is Nothing)
 
-            lbl.AutoSize = True
-            lbl.MaximumSize = New Size(450, 0)
+            ' The text wraps within 450 px; the label takes the size of the wrapped text, as
+            ' AutoSize with a MaximumSize would (under Mono that keeps only the first line).
             lbl.Location = New Point(IIf(pic.Visible, 56, 12), 18)
             lbl.Text = Prompt
+            lbl.Size = lbl.GetPreferredSize(New Size(450, 0))
             frm.Controls.Add(pic)
             frm.Controls.Add(lbl)
 
@@ -113,10 +121,14 @@ Public Module modMsgBoxExInpBoxEx
 
             If WithSound Then
                 Select Case IconType
-                    Case eIcons.vbCritical : Media.SystemSounds.Hand.Play()
-                    Case eIcons.vbQuestion : Media.SystemSounds.Question.Play()
-                    Case eIcons.vbExclamation : Media.SystemSounds.Exclamation.Play()
-                    Case Else : Media.SystemSounds.Asterisk.Play()
+                    Case eIcons.vbCritical
+                        Media.SystemSounds.Hand.Play()
+                    Case eIcons.vbQuestion
+                        Media.SystemSounds.Question.Play()
+                    Case eIcons.vbExclamation
+                        Media.SystemSounds.Exclamation.Play()
+                    Case Else
+                        Media.SystemSounds.Asterisk.Play()
                 End Select
             End If
 

@@ -1,6 +1,7 @@
 ''' <summary>
 ''' Starts the add-in in the Outlook host as Outlook does, in a private world: application data,
-''' TEMP, VirusTotal store, an xdg-open that notes what it is asked to open, and the settings
+''' TEMP, VirusTotal store, an xdg-open that notes what it is asked to open (the Explorer stand-in,
+''' also on PATH, hands folders to it), and the settings
 ''' German with logging and "open each report" off. Dispose closes the host (the add-in shuts
 ''' down) and puts the settings, globals, culture and environment back.
 ''' </summary>
@@ -33,7 +34,7 @@ Public MustInherit Class HostTest
         Directory.CreateDirectory(strBin)
         File.WriteAllText(Path.Combine(strBin, "xdg-open"), "#!/bin/sh" & vbLf & "echo ""$1"" >> '" & Path.Combine(m_Dir, "opened.txt") & "'" & vbLf)
         Process.Start("chmod", "+x " & Path.Combine(strBin, "xdg-open")).WaitForExit()
-        Environment.SetEnvironmentVariable("PATH", strBin & Path.PathSeparator & m_Vars("PATH"))
+        Environment.SetEnvironmentVariable("PATH", strBin & Path.PathSeparator & Path.GetDirectoryName(GetType(Explorer).Assembly.Location) & Path.PathSeparator & m_Vars("PATH"))
         Environment.SetEnvironmentVariable("TEMP", Path.Combine(m_Dir, "temp"))
         Environment.SetEnvironmentVariable("VIRUSTOTAL_STORE", Directory.CreateDirectory(Path.Combine(m_Dir, "store")).FullName)
         Environment.SetEnvironmentVariable("VIRUSTOTAL_REQUESTS_PER_MINUTE", "1000")
@@ -49,7 +50,9 @@ Public MustInherit Class HostTest
         For Each strVar In s_Vars
             Environment.SetEnvironmentVariable(strVar, m_Vars(strVar))
         Next
-        CurrLang = m_Globals(0) : LangCode = m_Globals(1) : DoProto = m_Globals(2)
+        CurrLang = m_Globals(0)
+        LangCode = m_Globals(1)
+        DoProto = m_Globals(2)
         Threading.Thread.CurrentThread.CurrentUICulture = m_UICulture
         Threading.Thread.CurrentThread.CurrentCulture = m_Culture
         Threading.SynchronizationContext.SetSynchronizationContext(m_Context)
@@ -93,9 +96,15 @@ Public MustInherit Class HostTest
         Return File.ReadAllText(AppDataPath() & LOGFile)
     End Function
 
+    ''' <summary>Fails when the label cuts its text off, as Mono's AutoSize with a MaximumSize
+    ''' does: it must be as high as its text wrapped at its width.</summary>
+    Protected Shared Sub AssertShowsWhole(lbl As Label)
+        Assert.True(lbl.Height >= lbl.GetPreferredSize(New Drawing.Size(lbl.Width, 0)).Height, "cut off: " & lbl.Text)
+    End Sub
+
     ''' <summary>
     ''' Presses a ribbon button as the host does and handles the modal dialogs it opens, every
-    ''' 100 ms: a message box has its text noted (returned) and is closed; the add-in's dialog gets
+    ''' 100 ms: a message box has its text checked whole, noted (returned) and is closed; the add-in's dialog gets
     ''' its check started (its Activated event needs a window manager), and once the check has
     ''' stopped (done, or waiting out the rate limit) it goes to onMain until that returns True,
     ''' then it is closed. A failure, or a dialog still open after 30 s, closes every dialog and
@@ -113,6 +122,9 @@ Public MustInherit Class HostTest
                         If arrOpen.Length = 0 Then Return
                         Dim frm As frmMain = TryCast(arrOpen.Last(), frmMain)
                         If frm Is Nothing Then
+                            For Each lbl In arrOpen.Last().Controls.OfType(Of Label)()
+                                AssertShowsWhole(lbl)
+                            Next
                             lstBoxes.Add(String.Join(vbLf, arrOpen.Last().Controls.OfType(Of Label)().Select(Function(l) l.Text)))
                             arrOpen.Last().Close()
                         ElseIf frm IsNot frmStarted Then
@@ -124,7 +136,7 @@ Public MustInherit Class HostTest
                     Catch ex As Exception
                         tmr.Stop()
                         exFault = ex
-                        For Each frmOpen In arrOpen
+                        For Each frmOpen In arrOpen.Reverse()
                             frmOpen.Close()
                         Next
                     End Try

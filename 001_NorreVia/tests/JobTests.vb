@@ -50,6 +50,7 @@ Public Class JobTests
                       Assert.True(File.Exists(New Uri(Assert.IsType(Of VirusTotalNet.Results.ScanResult)(r.Tag).Permalink).LocalPath))
                   Next
                   Assert.Equal(Res.txtCheckDone & Res.txtResultsClickButton, frm.lblHint.Text)
+                  AssertShowsWhole(frm.lblHint)
                   Return True
               End Function)
 
@@ -81,6 +82,8 @@ Public Class JobTests
                   If frm.btnAbort.Visible Then
                       If blnWaited OrElse Not frm.tmrWait.Enabled Then Return False
                       Assert.Equal(Res.HintVTBusy, frm.lblHint.Text)
+                      AssertShowsWhole(frm.lblHint)
+                      Assert.True(frm.lblHint.Right < frm.btnAbort.Left AndAlso frm.lblHint.Bottom <= frm.pbStatus.Top)
                       Assert.False(frm.btnDone.Enabled)
                       ' The quota is back; the minute's wait is cut short.
                       Environment.SetEnvironmentVariable("VIRUSTOTAL_REQUESTS_PER_MINUTE", "1000")
@@ -130,7 +133,8 @@ Public Class JobTests
     End Sub
 
     <Fact>
-    Public Sub Job08_OptionsSaveAndSwitchDialogAndRibbonLanguage()
+    Public Sub Job08_OptionsSaveSwitchLanguageAndOpenTheLogFolder()
+        SaveSetting("DranoNia", "OlAttachmScanner", "DoProto", "1")
         Dim objModule As AddinModule = StartHost({})
 
         Press(objModule.rbtnOptions,
@@ -141,6 +145,7 @@ Public Class JobTests
                   frm.ucCommOptions.cboLanguage.SelectedIndex = 1
                   Assert.Equal("Done", frm.btnDone.Text)
                   Assert.Equal("Options", frm.pgOptions.Text)
+                  frm.ucCommOptions.btnExplorerLOG.PerformClick()
                   Return True
               End Function)
 
@@ -150,6 +155,8 @@ Public Class JobTests
         ' The host reads the captions again once the click has returned.
         Dim arrButtons As Button() = m_Host.Controls.OfType(Of FlowLayoutPanel)().SelectMany(Function(p) p.Controls.OfType(Of Button)()).ToArray()
         WaitFor(Function() arrButtons.Any(Function(b) b.Text = "Options") AndAlso arrButtons.Any(Function(b) b.Text = "Check with VirusTotal"))
+        ' "Folder" starts explorer.exe with the log's folder; its stand-in hands it to xdg-open.
+        Assert.Equal(SubSlash(AppDataPath()), Assert.Single(Opened(1)))
     End Sub
 
     <Fact>

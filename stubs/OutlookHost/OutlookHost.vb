@@ -18,9 +18,13 @@ Namespace OutlookHost
             Dim files As New List(Of String), messageClass As String = "IPM.Note", noSelection As Boolean = False
             For i As Integer = 1 To args.Length - 1
                 Select Case args(i)
-                    Case "--class" : i += 1 : messageClass = args(i)
-                    Case "--no-selection" : noSelection = True
-                    Case Else : files.Add(args(i))
+                    Case "--class"
+                        i += 1
+                        messageClass = args(i)
+                    Case "--no-selection"
+                        noSelection = True
+                    Case Else
+                        files.Add(args(i))
                 End Select
             Next
             Dim objHost As New Host(args(0), files, messageClass, noSelection)

@@ -518,7 +518,7 @@ namespace DranoNia.AutoUpdate.Controller {
                     switch( ( FreeUpdateDialog.FreeUpdateDialogResult )( ( FreeUpdateDialog )sender ).Result ) {
                         case FreeUpdateDialog.FreeUpdateDialogResult.SkipThisVersion:
                             SetRegistryValue( "SkippedVersion", LatestFreeUpdate.VersionNumber );
-                                m_skippedVersion = Version.Parse( LatestFreeUpdate.VersionNumber );
+                            m_skippedVersion = Version.Parse( LatestFreeUpdate.VersionNumber );
                             break;
                         case FreeUpdateDialog.FreeUpdateDialogResult.DownloadAndInstall:
                             DownloadLatestFreeRelease();
@@ -542,7 +542,7 @@ namespace DranoNia.AutoUpdate.Controller {
                     switch( ( PaidUpdateDialog.PaidUpdateDialogResult )( ( PaidUpdateDialog )sender ).Result ) {
                         case PaidUpdateDialog.PaidUpdateDialogResult.SkipThisVersion:
                             SetRegistryValue( "SkippedVersion", LatestPaidUpdate.VersionNumber );
-                                m_skippedVersion = Version.Parse( LatestPaidUpdate.VersionNumber );
+                            m_skippedVersion = Version.Parse( LatestPaidUpdate.VersionNumber );
                             break;
                         case PaidUpdateDialog.PaidUpdateDialogResult.BuyNow:
                             Process.Start( "http://www.shop.example/katalog/" + m_productInformations.Code );
