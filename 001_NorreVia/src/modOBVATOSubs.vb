@@ -150,13 +150,21 @@ Public Module modOBVATOSubs
 
         For i As Integer = 1 To Math.Max(intCount, 1)
             Select Case strSound
-                Case "SystemAsterisk" : Media.SystemSounds.Asterisk.Play()
-                Case "SystemExclamation" : Media.SystemSounds.Exclamation.Play()
-                Case "SystemHand" : Media.SystemSounds.Hand.Play()
-                Case "SystemQuestion" : Media.SystemSounds.Question.Play()
+                Case "SystemAsterisk"
+                    Media.SystemSounds.Asterisk.Play()
+                Case "SystemExclamation"
+                    Media.SystemSounds.Exclamation.Play()
+                Case "SystemHand"
+                    Media.SystemSounds.Hand.Play()
+                Case "SystemQuestion"
+                    Media.SystemSounds.Question.Play()
                 Case Else
                     Using objPlayer As New Media.SoundPlayer(strSound)
-                        If WaitForEnd Then objPlayer.PlaySync() Else objPlayer.Play()
+                        If WaitForEnd Then
+                            objPlayer.PlaySync()
+                        Else
+                            objPlayer.Play()
+                        End If
                     End Using
             End Select
         Next

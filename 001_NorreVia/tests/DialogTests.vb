@@ -23,31 +23,4 @@ Public Class DialogTests
         End Using
     End Sub
 
-    <Fact>
-    Public Sub LanguageSwitchSavesSettingsAndRaisesEvent()
-        Dim strOldLangCode As String = GetSetting("DranoNia", "OlAttachmScanner", "LangCode", Missing)
-        Dim strOldCurrLang As String = GetSetting("DranoNia", "OlAttachmScanner", "CurrLang", Missing)
-        Dim intCurrLang As Integer = CurrLang
-        Dim strLangCode As String = LangCode
-        Dim strRaised As String = Nothing
-        Try
-            CurrLang = 0
-            Using uc As New ucCommonOptions
-                AddHandler uc.ucCO_LanguageChanged, Sub(strLang As String) strRaised = strLang
-                uc.cboLanguage.SelectedIndex = 1
-            End Using
-
-            Assert.Equal("en-US", strRaised)
-            Assert.Equal(1, CurrLang)
-            Assert.Equal("en-US", LangCode)
-            Assert.Equal("en-US", GetSetting("DranoNia", "OlAttachmScanner", "LangCode", ""))
-            Assert.Equal("1", GetSetting("DranoNia", "OlAttachmScanner", "CurrLang", ""))
-        Finally
-            RestoreSetting("LangCode", strOldLangCode)
-            RestoreSetting("CurrLang", strOldCurrLang)
-            CurrLang = intCurrLang
-            LangCode = strLangCode
-        End Try
-    End Sub
-
 End Class

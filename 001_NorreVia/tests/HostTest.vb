@@ -91,11 +91,6 @@ Public MustInherit Class HostTest
         Return File.ReadAllLines(strFile)
     End Function
 
-    Protected Function ReadLog() As String
-        CloseLOG()
-        Return File.ReadAllText(AppDataPath() & LOGFile)
-    End Function
-
     ''' <summary>Fails when the label cuts its text off, as Mono's AutoSize with a MaximumSize
     ''' does: it must be as high as its text wrapped at its width.</summary>
     Protected Shared Sub AssertShowsWhole(lbl As Label)

@@ -150,6 +150,8 @@ Public Class JobTests
               End Function)
 
         Assert.Equal("1", GetSetting("DranoNia", "OlAttachmScanner", "OpenEachReport", ""))
+        Assert.Equal("en-US", GetSetting("DranoNia", "OlAttachmScanner", "LangCode", ""))
+        Assert.Equal("1", GetSetting("DranoNia", "OlAttachmScanner", "CurrLang", ""))
         Assert.Equal("Options", objModule.rbtnOptions.Caption)
         Assert.Equal("Check with VirusTotal", objModule.rbtnVTScanner.Caption)
         ' The host reads the captions again once the click has returned.

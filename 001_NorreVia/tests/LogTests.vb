@@ -16,11 +16,6 @@ Public Class LogTests
         DoProto = m_DoProto
     End Sub
 
-    Private Function ReadLog() As String
-        CloseLOG()
-        Return File.ReadAllText(m_LogFile)
-    End Function
-
     <Fact>
     Public Sub WritesOnlyWithLoggingOnExceptErrorLines()
         DoProto = False

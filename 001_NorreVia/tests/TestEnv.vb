@@ -23,6 +23,12 @@ Friend Module TestEnv
         End If
     End Sub
 
+    ''' <summary>Closes the add-in's log and returns what it holds.</summary>
+    Friend Function ReadLog() As String
+        CloseLOG()
+        Return File.ReadAllText(AppDataPath() & LOGFile)
+    End Function
+
     ''' <summary>Pumps the message queue until blnCond holds; fails after 30 s.</summary>
     Friend Sub WaitFor(blnCond As Func(Of Boolean))
         Dim dtEnd As DateTime = Now.AddSeconds(30)

@@ -124,14 +124,22 @@ Namespace OutlookHost
                 Dim btn As New Button With {.AutoSize = True, .Tag = Components.OfType(Of ADXRibbonButton).First(Function(b) b.Id = strId)}
                 AddHandler btn.Click, AddressOf RibbonButton_Click
                 AddHandler CType(btn.Tag, ADXRibbonComponent).Invalidated, Sub() InvalidateRibbon()
-                If el.Ancestors(ns + "contextMenu").Any() Then m_contextMenu.Controls.Add(btn) Else m_ribbon.Controls.Add(btn)
+                If el.Ancestors(ns + "contextMenu").Any() Then
+                    m_contextMenu.Controls.Add(btn)
+                Else
+                    m_ribbon.Controls.Add(btn)
+                End If
             Next
             ReadCaptions()
         End Sub
 
         ''' <summary>Like Office, reads the captions again once the add-in's code has returned.</summary>
         Public Sub InvalidateRibbon() Implements IRibbonUI.Invalidate
-            If IsHandleCreated Then BeginInvoke(New MethodInvoker(AddressOf ReadCaptions)) Else ReadCaptions()
+            If IsHandleCreated Then
+                BeginInvoke(New MethodInvoker(AddressOf ReadCaptions))
+            Else
+                ReadCaptions()
+            End If
         End Sub
 
         Private Sub ReadCaptions()
