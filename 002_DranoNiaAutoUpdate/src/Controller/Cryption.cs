@@ -1,6 +1,8 @@
 using System;
 using System.IO;                   // .NET Framework 4.5
+using System.Linq;
 using System.Security.Cryptography; // pour crypter - décrypter
+using System.Security.Cryptography.Pkcs; // pour vérifier la signature Authenticode
 using System.Security.Cryptography.X509Certificates; // pour vérifié les certificats
 
 namespace DranoNia.AutoUpdate.Controller
@@ -27,7 +29,8 @@ namespace DranoNia.AutoUpdate.Controller
             {
                 // on utilise la class X509 de la 'System.Security'
                 certificate = X509Certificate.CreateFromSignedFile(filePath);
-                return certificate.GetPublicKeyString() == PUBLICKEY;
+                // Le certificat ne fait que nommer le signataire : sa signature doit aussi couvrir le fichier tel qu'il est
+                return certificate.GetPublicKeyString() == PUBLICKEY && CheckSignature(filePath, certificate);
             }
             catch (Exception ex)
             {
@@ -35,6 +38,41 @@ namespace DranoNia.AutoUpdate.Controller
             }
 
 
+        }
+
+        /// <summary>
+        /// Vérifier la signature Authenticode : le bloc PKCS #7 de la table des certificats doit être signé par ce certificat,
+        /// sur le condensé du fichier sans la somme de contrôle, l'entrée et la table des certificats
+        /// </summary>
+        /// <param name="filePath">Fichier signé</param>
+        /// <param name="certificate">Certificat du signataire</param>
+        private static bool CheckSignature(string filePath, X509Certificate certificate)
+        {
+            byte[] file = File.ReadAllBytes(filePath);
+            int optionalHeader = BitConverter.ToInt32(file, 0x3C) + 24; // signature PE (4) + en-tête COFF (20)
+            int checkSum = optionalHeader + 64;
+            int certEntry = optionalHeader + (BitConverter.ToUInt16(file, optionalHeader) == 0x20B ? 144 : 128); // PE32+ : PE32
+            int certTable = BitConverter.ToInt32(file, certEntry);
+            int certSize = BitConverter.ToInt32(file, certEntry + 4);
+
+            // WIN_CERTIFICATE : dwLength, wRevision, wCertificateType, puis le bloc PKCS #7
+            SignedCms signedCms = new SignedCms();
+            signedCms.Decode(file.Skip(certTable + 8).Take(BitConverter.ToInt32(file, certTable) - 8).ToArray());
+            signedCms.CheckSignature(true); // CryptographicException si la signature est fausse
+            SignerInfo signer = signedCms.SignerInfos[0];
+            if (!signer.Certificate.Equals(certificate))
+                return false;
+
+            using (HashAlgorithm hash = HashAlgorithm.Create(signer.DigestAlgorithm.FriendlyName))
+            {
+                hash.TransformBlock(file, 0, checkSum, null, 0);
+                hash.TransformBlock(file, checkSum + 4, certEntry - checkSum - 4, null, 0);
+                hash.TransformBlock(file, certEntry + 8, certTable - certEntry - 8, null, 0);
+                hash.TransformFinalBlock(file, certTable + certSize, file.Length - certTable - certSize);
+                // SpcIndirectDataContent se termine par le condensé signé du fichier
+                byte[] content = signedCms.ContentInfo.Content;
+                return content.Skip(content.Length - hash.Hash.Length).SequenceEqual(hash.Hash);
+            }
         }
         #endregion
 
@@ -48,7 +86,7 @@ namespace DranoNia.AutoUpdate.Controller
         {
 
             Aes myAes = null;
-            ICryptoTransform encryptor; // Transformation des données à chiffrer
+            ICryptoTransform encryptor = null; // Transformation des données à chiffrer
 
             byte[] cryptedBytes = null;
             try
@@ -61,7 +99,8 @@ namespace DranoNia.AutoUpdate.Controller
                 myAes.Mode = CipherMode.CBC;
 
                 // générer une clé
-                myAes.Key = SHA256.Create().ComputeHash(System.Text.Encoding.ASCII.GetBytes(CRYPTOKEY + productCode));
+                using (SHA256 sha256 = SHA256.Create())
+                    myAes.Key = sha256.ComputeHash(System.Text.Encoding.ASCII.GetBytes(CRYPTOKEY + productCode));
 
                 myAes.Padding = PaddingMode.PKCS7; // de PKCS #7, RFC 5652 (ancien : RFC 3852 voir formule de calcul)
                 myAes.GenerateIV(); // Le vecteur d'initialisation aléatoire (pour la première transformation)
@@ -87,6 +126,11 @@ namespace DranoNia.AutoUpdate.Controller
 
                 throw ex;
             }
+            finally
+            {
+                encryptor?.Dispose();
+                myAes?.Dispose();
+            }
 
 
         }
@@ -99,6 +143,7 @@ namespace DranoNia.AutoUpdate.Controller
         public static byte[] DecryptBytes(byte[] cryptedBytes, string productCode)
         {
             Aes myAes = null;
+            ICryptoTransform decryptor = null; // Transformation pour le décryptage
             byte[] mIVBytes = null; // IV en octets
 
             try
@@ -111,7 +156,8 @@ namespace DranoNia.AutoUpdate.Controller
                 myAes.Mode = CipherMode.CBC;
 
                 // générer une clé
-                myAes.Key = SHA256.Create().ComputeHash(System.Text.Encoding.ASCII.GetBytes(CRYPTOKEY + productCode));
+                using (SHA256 sha256 = SHA256.Create())
+                    myAes.Key = sha256.ComputeHash(System.Text.Encoding.ASCII.GetBytes(CRYPTOKEY + productCode));
                 myAes.Padding = PaddingMode.PKCS7; // de PKCS #7, RFC 5652 (ancien : RFC 3852 voir formule de calcul)
 
                 //Lecture des octets chiffrés
@@ -122,7 +168,7 @@ namespace DranoNia.AutoUpdate.Controller
                 myAes.IV = mIVBytes;
 
                 // Le décryptage : 
-                ICryptoTransform decryptor = myAes.CreateDecryptor(myAes.Key, myAes.IV); // Transformation de Matrice pour le décryptage.
+                decryptor = myAes.CreateDecryptor(myAes.Key, myAes.IV); // Transformation de Matrice pour le décryptage.
 
                 //  Lecture des octets chiffrés avec vider le flux dans writer
                 using (MemoryStream encrytedStream = new MemoryStream())
@@ -139,6 +185,11 @@ namespace DranoNia.AutoUpdate.Controller
             catch (Exception ex)
             {
                 throw ex;
+            }
+            finally
+            {
+                decryptor?.Dispose();
+                myAes?.Dispose();
             }
 
 

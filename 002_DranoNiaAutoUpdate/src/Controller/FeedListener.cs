@@ -141,8 +141,8 @@ namespace DranoNia.AutoUpdate.Controller
         /// <summary>
         /// Download update feed from DranoNia server
         /// <param name="automaticCheck">Indicates if feed is requested automatically or on user request. 
-        /// The redirection, error and gone count is increased in case of requests to the server,
-        /// and method retries to download in case of temporary or permanent redirections if value is true</param>
+        /// The error and gone count is increased in case of requests to the server if value is true;
+        /// the method retries to download in case of temporary or permanent redirections and counts them either way</param>
         /// </summary>
         public Boolean DownloadUpdateFeed(Boolean automaticCheck)
         {
@@ -211,13 +211,12 @@ namespace DranoNia.AutoUpdate.Controller
                         }
                     }
 
-                    // 6) Increment redirection count in case of a temporary or permanent redirection and if call is not triggered by user
-                    if ((httpResponse.StatusCode == HttpStatusCode.MovedPermanently ||
+                    // 6) Increment redirection count in case of a temporary or permanent redirection, also on user request, as it ends the redirection loop
+                    if (httpResponse.StatusCode == HttpStatusCode.MovedPermanently ||
                         httpResponse.StatusCode == HttpStatusCode.Found ||
                         httpResponse.StatusCode == HttpStatusCode.SeeOther ||
                         httpResponse.StatusCode == HttpStatusCode.TemporaryRedirect ||
                         httpResponse.StatusCode == (HttpStatusCode)308)
-                        && automaticCheck)
                     {
                         m_parent.Logger.Info("StatusCode " + httpResponse.StatusCode.ToString() + " - RedirectionCount erhöht, neuer Wert " + this.RedirectionCount.ToString());
                         this.RedirectionCount++;
@@ -236,11 +235,10 @@ namespace DranoNia.AutoUpdate.Controller
                             oldFeedFileName = this.FileName;
                             using (MemoryStream ms = new MemoryStream())
                             {
-                                // GetTempFileName creates an empty file in the system temp folder;
-                                // only its name is kept and the feed is written under that name
-                                // inside WorkDirectory. The old name is kept in oldFeedFileName so
+                                // A random name, under which the feed is written inside
+                                // WorkDirectory. The old name is kept in oldFeedFileName so
                                 // it can be restored if the new feed does not load.
-                                this.FileName = Path.GetFileName(Path.GetTempFileName());
+                                this.FileName = Path.GetRandomFileName();
                                 httpResponse.GetResponseStream().CopyTo(ms);
                                 File.WriteAllBytes(Path.Combine(m_parent.WorkDirectory, this.FileName), ms.ToArray());
 

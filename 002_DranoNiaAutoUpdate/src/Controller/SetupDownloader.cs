@@ -62,6 +62,10 @@ namespace DranoNia.AutoUpdate.Controller {
                 m_client.DownloadFileAsync( new Uri( m_parent.LatestFreeUpdate.DownloadURL ), Path.Combine( m_parent.WorkDirectory, Path.GetFileName( m_parent.LatestFreeUpdate.DownloadURL ) ) );
             } catch( Exception e ) {
                 m_parent.Logger.Error( e );
+                // No download runs, so its completion handler neither disposes the client nor ends the pop-up.
+                if( m_client != null )
+                    m_client.Dispose();
+                m_parent.DownloadFinished( new AsyncCompletedEventArgs( e, false, null ) );
             }
         }
 

@@ -280,8 +280,8 @@ namespace DranoNia.AutoUpdate.View
       {
         // Centres on the work area, not the full screen, so the taskbar is excluded; this relies
         // on Width and Height being set, since NaN here would leave Left and Top as NaN.
-        this.Left = (SystemParameters.WorkArea.Width / 2) - (this.Width / 2);
-        this.Top = (SystemParameters.WorkArea.Height / 2) - (this.Height / 2);
+        this.Left = SystemParameters.WorkArea.Left + (SystemParameters.WorkArea.Width / 2) - (this.Width / 2);
+        this.Top = SystemParameters.WorkArea.Top + (SystemParameters.WorkArea.Height / 2) - (this.Height / 2);
 
         // Title is set here, not in the constructor, so it uses the product name at load time.
         this.Title = string.Format(FreeUpdateDialog_Lang.txtTitle, m_controller.ProductName);

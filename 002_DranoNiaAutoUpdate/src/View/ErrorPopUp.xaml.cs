@@ -110,6 +110,7 @@ namespace DranoNia.AutoUpdate.View
     {
       try
       {
+        m_autoClose.Stop();
         this.Result = (int)ErrorPopUpResult.Close;
       }
       catch (Exception ex)

@@ -66,9 +66,8 @@ namespace DranoNia.AutoUpdate.View
                 m_buttonActivatorCounter = 5;
                 btnDownloadAndInstallNow.IsEnabled = false;
                 btnDownloadAndInstallNow.Content = DialogTexts.txtDownloadAndInstallNow + " (" + m_buttonActivatorCounter.ToString() + ")";
-                // Skip stays hidden during the countdown; the end of the countdown enables it but
-                // does not make it visible again.
-                btnSkipThisVersion.Visibility = Visibility.Hidden;
+                // Skip stays disabled during the countdown; the end of the countdown enables it.
+                btnSkipThisVersion.IsEnabled = false;
             }
 
             string dialogContent = "";

@@ -68,6 +68,7 @@ namespace DranoNia.AutoUpdate.View
         {
             try
             {
+                m_autoClose.Stop();
                 Result = (int)SuccessfulPopUpResult.Close;
             }
             catch (Exception ex)

@@ -86,6 +86,8 @@ namespace DranoNia.AutoUpdate.View
             {
                 Owner = (Window)sender;
                 Show();
+                // Sizes and moves seen while the owner was hidden were skipped, so the overlay is placed now.
+                OnSizeLocationChanged();
             }
         }
 
@@ -139,6 +141,10 @@ namespace DranoNia.AutoUpdate.View
         {
             try
             {
+                // Until the owner is visible and set, and this window is shown, there is nothing to place.
+                if (Owner == null || PresentationSource.FromVisual(this) == null)
+                    return;
+
                 // Get translation points
                 var topLeft = m_placementTarget.TranslatePoint(new Point(), Owner);
                 // Width and height are used as the size, not as a corner; since the origin stays
