@@ -247,15 +247,17 @@ Public Class AddinModule
 
         Try
             ' GetFileName drops any directory part of the attachment name, so only the bare
-            ' name is placed under %TEMP%\VTScanner.
+            ' name is placed under %TEMP%\VTScanner\<position>. The attachment's position in its
+            ' item gives each one a folder of its own, so two attachments of the same name don't
+            ' overwrite each other.
             strName = IO.Path.GetFileName(Att.FileName)
             strDirectory = Environ("TEMP")
-            strDirectory = AddSlash(strDirectory) & "VTScanner"
+            strDirectory = AddSlash(AddSlash(strDirectory) & "VTScanner") & Att.Index
             CreatePathDirs(strDirectory)
             ' GetFullPath resolves "." and ".." segments. The result must start with the base
             ' folder, which carries a trailing separator so that a sibling such as
-            ' "VTScanner2" does not match. It must also be longer than the base. A file name
-            ' of ".." resolves to the TEMP folder itself and fails the prefix test, and an
+            ' "VTScanner\12" does not match "VTScanner\1". It must also be longer than the base. A
+            ' file name of ".." resolves to the VTScanner folder and fails the prefix test, and an
             ' empty name resolves to the base folder and fails the length test.
             Dim strBaseDir As String = IO.Path.GetFullPath(AddSlash(strDirectory))
             strName = IO.Path.GetFullPath(AddSlash(strDirectory) & strName)
@@ -284,6 +286,8 @@ Public Class AddinModule
                         Return ""
                     End If
                 End If
+                ' Kept or not, the attachment has no saved copy to scan.
+                Return ""
             End If
             Return strName
         Catch ex As Exception
@@ -348,9 +352,9 @@ Public Class AddinModule
             If objOLMail.Attachments.Count = 0 Then
                 MsgBoxError(My.Resources.AddInResources.ErrNoAttachments, "", "", False)
             Else
-                ' Every attachment is saved into the same VTScanner folder. Attachments that
-                ' fail to save are left out, and the dialog still opens with whatever list
-                ' remains.
+                ' Every attachment is saved under the VTScanner folder, each in a folder of its
+                ' own. Attachments that fail to save are left out, and the dialog still opens
+                ' with whatever list remains.
                 For Each objAttach In objOLMail.Attachments
                     strName = SaveAttachment(objAttach)
                     If strName <> "" Then ArrFiles.Add(strName)

@@ -106,9 +106,13 @@ Public Class frmMain
                     With ThisRow
 
                         'Set fileicons
-                        Dim exIcon As Bitmap = Icon.ExtractAssociatedIcon(strFile).ToBitmap()
+                        Dim objIcon As Icon = Icon.ExtractAssociatedIcon(strFile)
+                        Dim exIcon As Bitmap = objIcon.ToBitmap()
 
                         .Cells(colFileIcon.Index).Value = ScaleImage(exIcon, 24, 24)
+                        ' The cell holds the scaled copy; the icon and its bitmap are released here.
+                        exIcon.Dispose()
+                        objIcon.Dispose()
 
                         'Set Filename
                         .Cells(colFilename.Index).Value = FilenameOnly(strFile)
@@ -321,12 +325,14 @@ Public Class frmMain
     Private Sub picHint_Click(sender As Object, e As EventArgs) Handles picHint.Click
         Dim runningRow As DataGridViewRow
         ' Ctrl+click on the hint picture clears every stored result, so all files are checked
-        ' again.
-        If My.Computer.Keyboard.CtrlKeyDown Then
+        ' again. The progress bar stays visible while a run, or its wait for the rate limit, is
+        ' going on; only after that may a new run start, shown again by the progress bar.
+        If My.Computer.Keyboard.CtrlKeyDown And Not pbStatus.Visible Then
             For Each runningRow In dgvFiles.Rows
                 runningRow.Tag = Nothing
             Next
 
+            pbStatus.Visible = True
             CheckFiles()
         End If
 

@@ -40,21 +40,24 @@ Public Class JobTests
 
     <Fact>
     Public Sub Job03_ScanChecksEachAttachmentOfTheSelectedMail()
-        Dim objModule As AddinModule = StartHost({MakeFile("a.txt", "alpha"), MakeFile("b.bin", "beta")})
+        ' The third attachment has the first one's name: each is saved and checked on its own.
+        Dim objModule As AddinModule = StartHost({MakeFile("a.txt", "alpha"), MakeFile("b.bin", "beta"), MakeFile(Path.Combine("other", "a.txt"), "gamma")})
 
         Press(objModule.sbtnRunAddIn,
               Function(frm)
-                  Assert.Equal(2, frm.dgvFiles.Rows.Count)
+                  Assert.Equal(3, frm.dgvFiles.Rows.Count)
                   For Each r As DataGridViewRow In frm.dgvFiles.Rows
                       Assert.Equal(Res.txtReportFound, r.Cells(frm.colAction.Index).Value)
                       Assert.True(File.Exists(New Uri(Assert.IsType(Of VirusTotalNet.Results.ScanResult)(r.Tag).Permalink).LocalPath))
                   Next
+                  Assert.Equal(3, frm.dgvFiles.Rows.Cast(Of DataGridViewRow)().Select(Function(r) CType(r.Tag, VirusTotalNet.Results.ScanResult).Permalink).Distinct().Count())
                   Assert.Equal(Res.txtCheckDone & Res.txtResultsClickButton, frm.lblHint.Text)
                   AssertShowsWhole(frm.lblHint)
                   Return True
               End Function)
 
-        Assert.True(File.Exists(Path.Combine(m_Dir, "temp", "VTScanner", "b.bin")))
+        Assert.Equal("alpha", File.ReadAllText(Path.Combine(m_Dir, "temp", "VTScanner", "1", "a.txt")))
+        Assert.True(File.Exists(Path.Combine(m_Dir, "temp", "VTScanner", "2", "b.bin")))
     End Sub
 
     <Fact>
@@ -71,9 +74,14 @@ Public Class JobTests
               End Function, New Outlook.AttachmentSelection(objAtt))
     End Sub
 
-    <Fact>
-    Public Sub Job05_RateLimitShowsBusyHintWaitsAndResumes()
-        Dim objModule As AddinModule = StartHost({MakeFile("a.txt", "alpha"), MakeFile("b.bin", "beta")})
+    <Theory>
+    <InlineData(2)>
+    <InlineData(1)>
+    Public Sub Job05_RateLimitShowsBusyHintWaitsAndResumes(intFiles As Integer)
+        Dim objModule As AddinModule = StartHost({MakeFile("a.txt", "alpha"), MakeFile("b.bin", "beta")}.Take(intFiles).ToArray())
+        ' One request a minute, none made yet: the first look-up goes through and its upload is
+        ' refused. The second row's look-up starts the wait; with one row, nothing follows the upload.
+        CType(GetType(VirusTotalNet.VirusTotal).GetField("s_requests", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static).GetValue(Nothing), Queue(Of DateTime)).Clear()
         Environment.SetEnvironmentVariable("VIRUSTOTAL_REQUESTS_PER_MINUTE", "1")
         Dim blnWaited As Boolean = False
 

@@ -78,6 +78,10 @@ Namespace Microsoft.Office.Interop.Outlook
             m_items.Remove(att)
         End Sub
 
+        Friend Function IndexOf(att As Attachment) As Integer
+            Return m_items.IndexOf(att)
+        End Function
+
         ' A snapshot, so an attachment may be deleted while the mail's attachments are walked.
         Public Function GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
             Return m_items.ToArray().GetEnumerator()
@@ -95,6 +99,13 @@ Namespace Microsoft.Office.Interop.Outlook
         End Sub
 
         Public Property FileName As String
+
+        ''' <summary>1-based position among the item's attachments, as in Outlook.</summary>
+        Public ReadOnly Property Index As Integer
+            Get
+                Return m_parent.IndexOf(Me) + 1
+            End Get
+        End Property
 
         Public Sub SaveAsFile(path As String)
             File.WriteAllBytes(path, m_bytes)
