@@ -41,7 +41,7 @@ namespace DranoNia.AutoUpdate.Tests {
             try {
                 File.WriteAllBytes( path, Encoding.ASCII.GetBytes( "MZ not a signed setup" ) );
                 try {
-                    accepted = Cryption.CheckCertifacte( path );
+                    accepted = Cryption.CheckCertificate( path );
                 } catch( Exception ) {
                     accepted = false;
                 }

@@ -171,11 +171,11 @@ namespace DranoNia.AutoUpdate.Controller {
         }
 
         /// <summary>
-        /// An unsigned file makes CheckCertifacte throw; that counts as a refusal like a foreign key.
+        /// An unsigned file makes CheckCertificate throw; that counts as a refusal like a foreign key.
         /// </summary>
         private bool IsSignatureAccepted( string setupPath ) {
             try {
-                return Cryption.CheckCertifacte( setupPath );
+                return Cryption.CheckCertificate( setupPath );
             } catch( Exception e ) {
                 m_parent.Logger.Error( e );
                 return false;
