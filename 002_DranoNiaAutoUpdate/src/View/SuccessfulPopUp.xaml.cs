@@ -7,7 +7,7 @@ using System.Windows.Threading;
 namespace DranoNia.AutoUpdate.View
 {
     /// <summary>
-    /// Interaction logic for SuccessfullPopUp.xaml
+    /// Interaction logic for SuccessfulPopUp.xaml
     /// </summary>
     public partial class SuccessfulPopUp : PopUp
     {
