@@ -106,16 +106,16 @@ namespace DranoNia.AutoUpdate.Controller
                 myAes.GenerateIV(); // Le vecteur d'initialisation aléatoire (pour la première transformation)
                 encryptor = myAes.CreateEncryptor(myAes.Key, myAes.IV); // Transformation de Matrice pour le cryptage
 
-                using (MemoryStream encrytedStream = new MemoryStream())
+                using (MemoryStream encryptedStream = new MemoryStream())
                 {
-                    using (CryptoStream cryptoStream = new CryptoStream(encrytedStream, encryptor, CryptoStreamMode.Write))
+                    using (CryptoStream cryptoStream = new CryptoStream(encryptedStream, encryptor, CryptoStreamMode.Write))
                     {
                         cryptoStream.Write(rawBytes, 0, rawBytes.Length); //  [0] = index, .Length = count
                     }
                     // Le vecteur d'initialisation est écrit au début du tableau chiffré
-                    cryptedBytes = new byte[myAes.IV.Length + encrytedStream.ToArray().Length];
+                    cryptedBytes = new byte[myAes.IV.Length + encryptedStream.ToArray().Length];
                     Array.Copy(myAes.IV, cryptedBytes, myAes.IV.Length);
-                    Array.Copy(encrytedStream.ToArray(), 0, cryptedBytes, myAes.IV.Length, encrytedStream.ToArray().Length);
+                    Array.Copy(encryptedStream.ToArray(), 0, cryptedBytes, myAes.IV.Length, encryptedStream.ToArray().Length);
                     return cryptedBytes;
                 }
 
@@ -144,7 +144,7 @@ namespace DranoNia.AutoUpdate.Controller
         {
             Aes myAes = null;
             ICryptoTransform decryptor = null; // Transformation pour le décryptage
-            byte[] mIVBytes = null; // IV en octets
+            byte[] ivBytes = null; // IV en octets
 
             try
             {
@@ -162,23 +162,23 @@ namespace DranoNia.AutoUpdate.Controller
 
                 //Lecture des octets chiffrés
                 // Les 16 premiers octets sont : Le vecteur d'initialisation IV
-                mIVBytes = new byte[16];
+                ivBytes = new byte[16];
                 // recupère le vecteur d'initialisation à partir du cryptage
-                Array.Copy(cryptedBytes, mIVBytes, 16);
-                myAes.IV = mIVBytes;
+                Array.Copy(cryptedBytes, ivBytes, 16);
+                myAes.IV = ivBytes;
 
                 // Le décryptage : 
                 decryptor = myAes.CreateDecryptor(myAes.Key, myAes.IV); // Transformation de Matrice pour le décryptage.
 
                 //  Lecture des octets chiffrés avec vider le flux dans writer
-                using (MemoryStream encrytedStream = new MemoryStream())
+                using (MemoryStream decryptedStream = new MemoryStream())
                 {
-                    using (CryptoStream cryptoStream = new CryptoStream(encrytedStream, decryptor, CryptoStreamMode.Write))
+                    using (CryptoStream cryptoStream = new CryptoStream(decryptedStream, decryptor, CryptoStreamMode.Write))
                     {
                         cryptoStream.Write(cryptedBytes, myAes.IV.Length, cryptedBytes.Length - myAes.IV.Length);
                     }
 
-                    return encrytedStream.ToArray();
+                    return decryptedStream.ToArray();
                 }
 
             }
