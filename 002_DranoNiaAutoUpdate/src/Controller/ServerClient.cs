@@ -747,11 +747,8 @@ namespace DranoNia.AutoUpdate.Controller {
         }
 
         public void SetRegistryValue( string name, string value ) {
-            List<byte> buffer = new List<byte>();
-
             try {
-                buffer.AddRange( Encoding.ASCII.GetBytes( value ) );
-                Registry.SetValue( m_registryKeyPath, name, Cryption.EncryptBytes( Compression.CompressBytes( buffer.ToArray() ), m_productInformations.Code ), RegistryValueKind.Binary );
+                Registry.SetValue( m_registryKeyPath, name, Cryption.EncryptBytes( Compression.CompressBytes( Encoding.ASCII.GetBytes( value ) ), m_productInformations.Code ), RegistryValueKind.Binary );
             } catch( Exception e ) {
                 m_logger.Error( e );
             }

@@ -117,7 +117,7 @@ namespace DranoNia.AutoUpdate.View
 
         // Downloads of unknown length (-1) or of 500,000,000 bytes or more are cancelled; the
         // later completion reports Cancelled, so the result becomes Abort, not Error.
-        if (e.TotalBytesToReceive == -1 || e.TotalBytesToReceive >= 500000000)
+        if (e.TotalBytesToReceive == -1 || e.TotalBytesToReceive >= SetupDownloader.MAXIMUMFILESIZE)
           this.Controller.CancelDownloading();
       }
       catch (Exception ex)

@@ -120,7 +120,7 @@ namespace DranoNia.AutoUpdate.View
                 if (e.ProgressPercentage >= 0)
                 {
                     // The ProgressBar range is 0 to 100 in XAML, so values above 100 show as full.
-                    this.pbProgress.Value = (double)e.ProgressPercentage;
+                    this.pbProgress.Value = e.ProgressPercentage;
                     this.tbProgressPercentage.Text = string.Format(DranoNia.AutoUpdate.Resources.PopUps.InstallPopUp.txtPercentage, e.ProgressPercentage.ToString());
                     this.pbProgress.Visibility = Visibility.Visible;
                     this.tbProgressPercentage.Visibility = Visibility.Visible;
