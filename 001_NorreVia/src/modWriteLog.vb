@@ -21,7 +21,7 @@ Module modWriteLog
     Public Sub OpenLOG()
         On Error Resume Next
 
-        Dim strLogFile As String = (AppDataPath() + "ErrorLOG.txt")
+        Dim strLogFile As String = AppDataPath() + LOGFile
         ' FileShare.ReadWrite lets an editor or Explorer open the file while this handle stays
         ' open, and Append creates the file if it is missing.
         fsLOG = New FileStream(strLogFile, FileMode.Append, FileAccess.Write, FileShare.ReadWrite)
@@ -104,7 +104,7 @@ Module modWriteLog
     Public Sub DeleteLOG(BeQuiet As Boolean)
         On Error Resume Next
 
-        Dim slogfile As String = (AppDataPath() + "ErrorLOG.txt")
+        Dim slogfile As String = AppDataPath() + LOGFile
         Dim Answ As Boolean
 
         If Not File.Exists(slogfile) Then
@@ -136,7 +136,7 @@ Module modWriteLog
         ' logging.
         CloseLOG()
 
-        Dim slogfile As String = (AppDataPath() + "ErrorLOG.txt")
+        Dim slogfile As String = AppDataPath() + LOGFile
         If Not File.Exists(slogfile) Then
             MsgBoxError(IIf(CurrLang = 0, "LOG-Datei nicht gefunden...", "LOG file not found..."), "", "", False)
         Else
@@ -164,14 +164,14 @@ Module modWriteLog
     Public Sub NotepadLOG()
         On Error Resume Next
 
-        Dim strFile As String = (AppDataPath() + "ErrorLOG.txt")
+        Dim strFile As String = AppDataPath() + LOGFile
         If Not File.Exists(strFile) Then
             MsgBoxError(IIf(CurrLang = 0, "LOG-Datei nicht gefunden...", "LOG file not found..."), "", "", False)
         Else
             ' Flushing makes the editor show entries still held in the buffer.
             If Not (sLOG Is Nothing) Then sLOG.Flush()
             If Not (fsLOG Is Nothing) Then fsLOG.Flush()
-            runURL((strFile), ProcessWindowStyle.Maximized, False)
+            runURL(strFile, ProcessWindowStyle.Maximized, False)
         End If
 
     End Sub
@@ -180,8 +180,8 @@ Module modWriteLog
     Public Sub ExplorerLOG()
         On Error Resume Next
 
-        Dim strPath As String = (AppDataPath())
-        If Not File.Exists(strPath & "ErrorLOG.txt") Then
+        Dim strPath As String = AppDataPath()
+        If Not File.Exists(strPath & LOGFile) Then
             MsgBoxError(IIf(CurrLang = 0, "LOG-Datei nicht gefunden...", "LOG file not found..."), "", "", False)
         Else
             If Not (sLOG Is Nothing) Then sLOG.Flush()
