@@ -122,10 +122,10 @@ Public Class frmMain
                         .Cells(colFilename.Index).ToolTipText = strFile
 
                         'Set filesizing
-                        Dim IEfileInfo As IO.FileInfo = New IO.FileInfo(strFile)
+                        Dim objFileInfo As IO.FileInfo = New IO.FileInfo(strFile)
                         ' Integer division to whole KB, with a minimum of 1. 300 bytes shows as 1
                         ' KB; 5,000 bytes shows as 4 KB.
-                        FileSize = CInt(IEfileInfo.Length \ 1024)
+                        FileSize = CInt(objFileInfo.Length \ 1024)
                         If FileSize < 1 Then FileSize = 1
                         .Cells(colFileSize.Index).Value = FileSize
 
@@ -405,9 +405,6 @@ Public Class frmMain
         Dim strFilePath As String = String.Empty
         Dim scanResult As ScanResult = Nothing
 
-        Dim brReader As IO.BinaryReader = Nothing
-        Dim memFile As IO.MemoryStream = Nothing
-
         Try
 
             SetActionRunning(r, My.Resources.AddInResources.ActionUpload)
@@ -443,18 +440,6 @@ Public Class frmMain
             WriteLOG("! UploadFile: " & ex.Message, False, 0)
             Return False
 
-        Finally
-            If Not memFile Is Nothing Then
-                memFile.Close()
-                memFile.Dispose()
-                memFile = Nothing
-            End If
-
-            If Not brReader Is Nothing Then
-                brReader.Close()
-                brReader.Dispose()
-                brReader = Nothing
-            End If
         End Try
 
     End Function
