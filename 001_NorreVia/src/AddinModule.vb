@@ -509,7 +509,7 @@ Public Class AddinModule
         Me.rSep1.Id = "rSep1"
         Me.rSep1.Ribbons = CType(16777217, AddinExpress.MSO.ADXRibbons)
         resources.ApplyResources(Me.rbtnVTLink, "rbtnVTLink")
-        Me.rbtnVTLink.Glyph = CType(resources.GetObject("rbtnVTLink.Glyph"), Object)
+        Me.rbtnVTLink.Glyph = resources.GetObject("rbtnVTLink.Glyph")
         Me.rbtnVTLink.Id = "rbtnVTLink"
         Me.rbtnVTLink.ImageTransparentColor = System.Drawing.Color.Transparent
         Me.rbtnVTLink.Ribbons = CType(16777217, AddinExpress.MSO.ADXRibbons)
